@@ -43,8 +43,12 @@ Module Mario
     ''' </summary>
     Public Declare Function GetKeyState Lib "user32" _
      Alias "GetAsyncKeyState" (ByVal vKey As Integer) As Short
+    Public Const VK_LEFT As Integer = 37
+    Public Const VK_UP As Integer = 38
+    Public Const VK_RIGHT As Integer = 39
+    Public Const VK_DOWN As Integer = 40
 
-    Public Declare Function mciSendString Lib "winmm.dll" Alias "mciSendStringA" (ByVal lpstrCommand As String, ByVal lpstrReturnString As String, ByVal uReturnLength As Integer, ByVal hwndCallback As Integer) As Integer
+    Public Declare Function mciSendString Lib "winmm.dll" Alias "mciSendStringA" (ByVal lpstrCommand As String, <MarshalAs(UnmanagedType.LPStr)> ByVal lpstrReturnString As String, ByVal uReturnLength As Integer, ByVal hwndCallback As Integer) As Integer
 
 
     Public Sub Game()

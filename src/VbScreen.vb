@@ -76,10 +76,10 @@ Module VbScreen
     'Not the best way to load resources, but works good enough
     Public Function GetResourcePath(ByVal fileName As String) As String
         ' Resolved against the program folder, not the working directory.
-        Return System.IO.Path.Combine(My.Application.Info.DirectoryPath, "Resources\" & fileName)
+        Return System.IO.Path.Combine(My.Application.Info.DirectoryPath, "Resources", fileName)
     End Function
     Public Function GetLevelPath(ByVal levelName As String) As String
-        Return System.IO.Path.Combine(My.Application.Info.DirectoryPath, "Levels\" & levelName)
+        Return System.IO.Path.Combine(My.Application.Info.DirectoryPath, "Levels", levelName)
     End Function
 
     ' Dette må tilføyes for å skalere screen.
