@@ -999,8 +999,8 @@ L1:
             PlayWAV("box.wav")
             Bokser(A, B - 1) = "M"
             Penger = Penger + 1
-        ElseIf Bokser(A, B - 1) <> "Q" Then
-            PlayWAV("Nothing.wav")
+        ElseIf Bokser(A, B - 1) <> "Q" And Bokser(A, B - 1) <> "L" And Bokser(A, B - 1) <> "4" And Bokser(A, B - 1) <> "5" Then
+            PlayWAV("nothing.wav")
         End If
 
         If Bokser(A, B - 1) = "Q" Then Bokser(A, B - 1) = "A"
