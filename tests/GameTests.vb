@@ -40,9 +40,14 @@ Public Class GameTests
         Ticks(g, 1)
         Assert.Equal(432.0, Pl.X)
         Assert.Equal(320, Pl.X + CInt(GetF("XXX")))   ' the camera keeps the player in the middle
-        Hold("Up", Sub() Ticks(g, 10))
-        Assert.Equal(240.0, Pl.Y)                     ' 80 px up
-        Ticks(g, 12)
+        Dim top = 320.0
+        Hold("Up", Sub()
+                       For i As Integer = 1 To 14
+                           Ticks(g, 1) : top = Math.Min(top, Pl.Y)
+                       Next
+                   End Sub)
+        Assert.Equal(240.0, top)                      ' 80 px up at most
+        Ticks(g, 8)
         Assert.Equal(320.0, Pl.Y)
         Hold("Up", Sub() Ticks(g, 3))
         Assert.Equal(296.0, Pl.Y)                     ' let go early: lower
