@@ -8,6 +8,7 @@ Imports System.Threading
 Module Helpers
     Private ReadOnly Flags As BindingFlags = BindingFlags.NonPublic Or BindingFlags.Public Or BindingFlags.Static
     Private Loaded As Boolean
+    Private ReadOnly Canvas As New Bitmap(640, 480) ' kept: a Graphics does not keep its Bitmap alive
 
     ''' <summary>Loads the fonts, pictures and sounds once, as Form1_Load does.</summary>
     Sub Init()
@@ -57,7 +58,7 @@ Module Helpers
         If x >= 0 Then p.X = x
         If y >= 0 Then p.Y = y
         Pl = p
-        Return Graphics.FromImage(New Bitmap(640, 480))
+        Return Graphics.FromImage(Canvas)
     End Function
 
     ''' <summary>Runs DoTicks count times and returns the last result (0 running, 1 restart).</summary>
