@@ -101,7 +101,7 @@ Module Mario
                     ' that size changes.
                     If BITvolIGJEN Is Nothing OrElse eX <> CInt(VbScreen.ScaledWidth) OrElse eY <> CInt(VbScreen.ScaledHeight) Then
                         If BITvolIGJEN IsNot Nothing Then BITvolIGJEN.Dispose()
-                        BITvolIGJEN = VbScreen.context.Allocate(G, New Rectangle(0, 0, VbScreen.ScaledWidth, VbScreen.ScaledHeight))
+                        BITvolIGJEN = VbScreen.context.Allocate(Form1.CreateGraphics, New Rectangle(0, 0, VbScreen.ScaledWidth, VbScreen.ScaledHeight))
                         eX = VbScreen.ScaledWidth
                         eY = VbScreen.ScaledHeight
                         Debug.Print("Reallocating buffer context")
@@ -183,7 +183,7 @@ Module Mario
                         BITvolIGJEN.Graphics.Transform = VbScreen.ScaledTransform
                         BITvolIGJEN.Graphics.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
                         BITvolIGJEN.Graphics.DrawImageUnscaled(B, 0, 0)
-                        BITvolIGJEN.Render(G)
+                        BITvolIGJEN.Render()
                     End Using
 
 

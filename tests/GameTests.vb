@@ -155,11 +155,4 @@ Public Class GameTests
         RunGame(Walk & "k Down; k Return; xdotool keydown Right; sleep 0.3; xdotool keyup Right; sleep 0.3", 5.5)
         Assert.InRange(Pl.X, 72, 160)                    ' a new game from the start
     End Sub
-
-    <Fact>
-    Sub ResizingScalesByOneFactor()
-        Global.Project1.My.MyProject.Forms.Form1.ClientSize = New Size(1280, 720)
-        Assert.Equal({960.0, 720.0}, {VbScreen.ScaledWidth, VbScreen.ScaledHeight})
-        Global.Project1.My.MyProject.Forms.Form1.ClientSize = New Size(713, 494)
-    End Sub
 End Class

@@ -122,6 +122,16 @@ Public Class ProgramTests
     End Sub
 
     <Fact>
+    Sub ResizingDuringPlayScalesThePictureByOneFactor()
+        Key("Return")
+        Xdo("windowsize " & Window() & " 1000 720")
+        Thread.Sleep(1000)
+        Dim b = Shot()
+        Assert.Equal(Color.FromArgb(139, 69, 19).ToArgb(), b.GetPixel(950, 700).ToArgb()) ' the ground, 1.5 times
+        Assert.Equal(Color.Black.ToArgb(), b.GetPixel(980, 700).ToArgb())                ' past the 960x720 picture
+    End Sub
+
+    <Fact>
     Sub EndClosesTheSoundsAndEnds()
         Key("Down") : Key("Down") : Key("Down") : Key("Return")
         Assert.True(Ended())
