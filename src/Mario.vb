@@ -53,6 +53,7 @@ Module Mario
 
     Public Sub Game()
         Dim BITvolIGJEN As BufferedGraphics
+        Dim BufferTarget As Graphics
         Dim eX, eY As Integer
         Dim A3, MIN As Short
         ' Any run-time error here, or in a called routine without its own handler such as
@@ -68,6 +69,7 @@ Module Mario
 
         Do
             VbScreen.Start()
+            If BITvolIGJEN IsNot Nothing Then BITvolIGJEN.Dispose() : BufferTarget.Dispose()
             eX = 0 : eY = 0 : BITvolIGJEN = Nothing
             Using G As Graphics = Form1.CreateGraphics
                 Dim gm As GameState = Nothing
@@ -100,8 +102,9 @@ Module Mario
                     ' The back buffer matches the scaled window size, so it is recreated whenever
                     ' that size changes.
                     If BITvolIGJEN Is Nothing OrElse eX <> CInt(VbScreen.ScaledWidth) OrElse eY <> CInt(VbScreen.ScaledHeight) Then
-                        If BITvolIGJEN IsNot Nothing Then BITvolIGJEN.Dispose()
-                        BITvolIGJEN = VbScreen.context.Allocate(Form1.CreateGraphics, New Rectangle(0, 0, VbScreen.ScaledWidth, VbScreen.ScaledHeight))
+                        If BITvolIGJEN IsNot Nothing Then BITvolIGJEN.Dispose() : BufferTarget.Dispose()
+                        BufferTarget = Form1.CreateGraphics
+                        BITvolIGJEN = VbScreen.context.Allocate(BufferTarget, New Rectangle(0, 0, VbScreen.ScaledWidth, VbScreen.ScaledHeight))
                         eX = VbScreen.ScaledWidth
                         eY = VbScreen.ScaledHeight
                         Debug.Print("Reallocating buffer context")
@@ -383,9 +386,9 @@ Bug:
 
             If N = 0 Then Objekter_Renamed(A).Y = Objekter_Renamed(A).Y + PixelGo * elapsedTicks
 
-            ' Objects leaving the grid are switched off. Passing this check keeps X - 1 and Y + 1
-            ' below inside the grid on those sides.
-            If X <= 0 Or Y < 0 Or X > E(0) + 1 Or (Y + 1) > E(1) Then
+            ' Objects leaving the grid are switched off. Passing this check keeps X - 1, X + 1 and
+            ' Y + 1 below inside the grid.
+            If X <= 0 Or Y < 0 Or (X + 1) > E(0) Or (Y + 1) > E(1) Then
                 Objekter_Renamed(A).Enabled = False
                 GoTo L1
             End If
@@ -719,7 +722,9 @@ L1:
     Public Delegate Function DoubleExtractor(state As GameState) As Double
 
     Public Sub DrawAll(G As Graphics, prevState As GameState, currState As GameState, deltaTicks As Double)
-        G.FillRectangle(New SolidBrush(VbScreen.BackColor), VbScreen.ScreenRect)
+        Using br As New SolidBrush(VbScreen.BackColor)
+            G.FillRectangle(br, VbScreen.ScreenRect)
+        End Using
 
         Dim A As Short
         Dim offsetX As Integer = LinearInterpolation(prevState, currState, deltaTicks, Function(s) s.offsetX)
@@ -910,7 +915,7 @@ L1:
 
         For Z = X To B
             For AA = Y To A
-                If Z >= 0 And AA >= 0 And Z <= E(0) + 1 And AA <= E(1) Then
+                If Z >= 0 And AA >= 0 And Z <= E(0) And AA <= E(1) Then
 
 
                     If Bokser(Z, AA) <> "A" And Bokser(Z, AA) <> "T" And Bokser(Z, AA) <> "U" And Bokser(Z, AA) <> "W" Then
@@ -1086,7 +1091,17 @@ L1:
 
         B = -(PixelGo)
         While Player_Renamed.Y <= VbScreen.ScreenHeight
-            DrawAll(G)
+            ' G draws into the game's offscreen bitmap, which reaches the window only after the
+            ' tick, so each frame of the fall is drawn into a bitmap of its own and scaled to the
+            ' window as the game loop does.
+            Using W As Graphics = Form1.CreateGraphics, bfr As BufferedGraphics = VbScreen.context.Allocate(W, New Rectangle(0, 0, VbScreen.ScaledWidth, VbScreen.ScaledHeight)),
+                Frame As New Bitmap(VbScreen.ScreenWidth, VbScreen.ScreenHeight, Imaging.PixelFormat.Format32bppPArgb), bg As Graphics = Graphics.FromImage(Frame)
+                DrawAll(bg)
+                bfr.Graphics.Transform = VbScreen.ScaledTransform
+                bfr.Graphics.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
+                bfr.Graphics.DrawImageUnscaled(Frame, 0, 0)
+                bfr.Render()
+            End Using
 
             If B <> PixelGo Then
                 B = B + 1

@@ -13,7 +13,7 @@ Module VbScreen
     Public ScreenHeight As Long = 480
     Public ScreenWidth As Long = 640
     ' Bakgrunnsflaten:
-    Public ScreenRect As Rectangle = New Rectangle(0, 0, ScreenWidth, ScreenWidth)
+    Public ScreenRect As Rectangle = New Rectangle(0, 0, ScreenWidth, ScreenHeight)
 
     ' Skjermen:
     Public ScaledWidth As Double = ScreenWidth
@@ -118,12 +118,14 @@ Module VbScreen
         Do Until ExitGame = True
 
             '--- (for double buffered drawing for smooth moving)
-            Using bfr As BufferedGraphics = context.Allocate _
-            (Form1.CreateGraphics, New Rectangle(0, 0, CInt(ScaledWidth), CInt(ScaledHeight)))    ' (+1 autoamtically lost due to .5 rounding...)
+            Using W As Graphics = Form1.CreateGraphics, bfr As BufferedGraphics = context.Allocate _
+            (W, New Rectangle(0, 0, CInt(ScaledWidth), CInt(ScaledHeight)))    ' (+1 autoamtically lost due to .5 rounding...)
                 '--- scale the buffer
                 bfr.Graphics.Transform = ScaledTransform
                 '--- draw the background
-                bfr.Graphics.FillRectangle(New SolidBrush(BackColor), ScreenRect)
+                Using br As New SolidBrush(BackColor)
+                    bfr.Graphics.FillRectangle(br, ScreenRect)
+                End Using
                 '--- draw everything
                 DrawStart(bfr.Graphics)
                 ' Multi tast: hver tast har sin egen plass i arrayen, så et trykk bare teller én gang:
@@ -213,7 +215,10 @@ Module VbScreen
                 '--- make sure all is displayed
                 Application.DoEvents()
                 '--- draw the completed buffer to the screen
-                bfr.Render(Form1.CreateGraphics)
+                ' (through a Graphics made after DoEvents, which may have closed the window)
+                Using target As Graphics = Form1.CreateGraphics
+                    bfr.Render(target)
+                End Using
                 '--- let the CPU cool down for a sec
                 System.Threading.Thread.Sleep(30)
                 '--- done!

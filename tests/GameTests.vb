@@ -109,13 +109,25 @@ Public Class GameTests
         Assert.Equal(50.0F, Pl.Udødelig)
         Ticks(g, 1)
         Assert.Equal(1, Pl.Hjerter)                      ' then a short safe time
+        Mario.DeleteAllObjekts()
+        Tiles()(79, 10) = "A"
+        Mario.CreateObjekt(79 * 32, 320, 0)              ' at the last column, no right wall
+        Mario.DoObjekts(g, 0, 1)
+        Assert.False(Objects()(0).Enabled)               ' leaves the grid
     End Sub
 
     <Fact>
     Sub DyingCostsALifeUntilTheGameIsOver()
         Dim g = Level(1, 48 * 32, 320)                   ' above the deadly 0
         Dim p = Pl : p.Liv = 3 : Pl = p
+        Dim f As Form = GetType(Form1).Assembly.GetType("Project1.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing).Form1
+        GetType(Form).GetEvent("Shown").RemoveEventHandler(f, [Delegate].CreateDelegate(GetType(EventHandler), f, "Form1_Shown"))
+        f.Show() : Application.DoEvents()                ' the window, without the game loop
         Ticks(g, 1)
+        Dim shot As New Bitmap(1, 1)
+        Graphics.FromImage(shot).CopyFromScreen(f.PointToScreen(New Point(300, 150)), Point.Empty, New Size(1, 1))
+        f.Hide()
+        Assert.Equal(Color.Aqua.ToArgb(), shot.GetPixel(0, 0).ToArgb())  ' the fall was drawn there
         Assert.Equal({2, 64}, {Pl.Liv, Pl.X})
         Mario.CreateObjekt(64, 320, 0)                  ' the last heart lost
         Ticks(g, 1)

@@ -25,6 +25,8 @@ Public Class RuleTests
         Assert.Equal(0, Mario.Colisjon(g, 1952, 320, True, "Right"))   ' W
         Assert.Equal(0, Mario.Colisjon(g, 120, 320, False, "Right"))   ' a coin, not taken
         Assert.Equal("I", Tiles()(4, 10))
+        Tiles()(79, 10) = "A"
+        Assert.Equal(0, Mario.Colisjon(g, 2528, 320, True, "Right"))   ' the last column, no right wall
         Assert.Equal(2, Mario.Colisjon(g, 1536, 328, True, "Down"))    ' deadly, reloaded
     End Sub
 
