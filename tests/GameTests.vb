@@ -120,7 +120,7 @@ Public Class GameTests
     Sub DyingCostsALifeUntilTheGameIsOver()
         Dim g = Level(1, 48 * 32, 320)                   ' above the deadly 0
         Dim p = Pl : p.Liv = 3 : Pl = p
-        Dim f As Form = GetType(Form1).Assembly.GetType("Project1.My.MyProject").GetProperty("Forms", BindingFlags.NonPublic Or BindingFlags.Static).GetValue(Nothing).Form1
+        Dim f = Global.Project1.My.MyProject.Forms.Form1
         GetType(Form).GetEvent("Shown").RemoveEventHandler(f, [Delegate].CreateDelegate(GetType(EventHandler), f, "Form1_Shown"))
         f.Show() : Application.DoEvents()                ' the window, without the game loop
         Ticks(g, 1)
