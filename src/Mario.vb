@@ -1,14 +1,14 @@
 Module Mario
     Public GameOver As Boolean
-    Private YYYY, Penger, XXXX, XY As Short
-    Private XXX, YYY As Integer
+    Private ClipTop, Penger, ClipLeft, ClipRight As Short
+    Private CameraX, CameraY As Integer
     Private Player_Renamed As Player
     Private Objekter_Renamed(999) As Objekter
     Private E(1) As Short
     Private State As Double
     Private Bokser(,) As String
     Private H As Short
-    Private ABFG As Short
+    Private LowerReach As Short
     Private LevelJustLoaded As Boolean
     Public Const SColor As Short = 24
     Public Pic1 As Image
@@ -136,8 +136,8 @@ Module Mario
                         gm = New GameState(
                         DirectCast(Objekter_Renamed.Clone, Objekter()),
                         Player_Renamed,
-                        XXX,
-                        YYY)
+                        CameraX,
+                        CameraY)
                         prevTickTime = curTickTime
                     End If
 
@@ -219,11 +219,11 @@ Bug:
         ' Centres the camera on the player. The new offset works out to ScreenWidth/2 - X, so with
         ' a 640 px screen and X = 1000 it becomes -680 and the player is drawn at 320. Scrolling
         ' stops within 9 columns of either level end; vertically the top margin is 7 rows.
-        If (Player_Renamed.X + XXX > (VbScreen.ScreenWidth / 2)) And (Int(Player_Renamed.X / 32) < E(0) - 9) Then XXX = CInt(XXX - (Player_Renamed.X + XXX - (VbScreen.ScreenWidth / 2)))
-        If (Player_Renamed.X + XXX < (VbScreen.ScreenWidth / 2)) And (Int(Player_Renamed.X / 32) > 9) Then XXX = CInt(XXX - (Player_Renamed.X + XXX - (VbScreen.ScreenWidth / 2)))
+        If (Player_Renamed.X + CameraX > (VbScreen.ScreenWidth / 2)) And (Int(Player_Renamed.X / 32) < E(0) - 9) Then CameraX = CInt(CameraX - (Player_Renamed.X + CameraX - (VbScreen.ScreenWidth / 2)))
+        If (Player_Renamed.X + CameraX < (VbScreen.ScreenWidth / 2)) And (Int(Player_Renamed.X / 32) > 9) Then CameraX = CInt(CameraX - (Player_Renamed.X + CameraX - (VbScreen.ScreenWidth / 2)))
 
-        If (Player_Renamed.Y + YYY > (VbScreen.ScreenHeight / 2)) And (Int(Player_Renamed.Y / 32) < E(1) - 9) Then YYY = CInt(YYY - (Player_Renamed.Y + YYY - (VbScreen.ScreenHeight / 2)))
-        If (Player_Renamed.Y + YYY < (VbScreen.ScreenHeight / 2)) And (Int(Player_Renamed.Y / 32) > 7) Then YYY = CInt(YYY - (Player_Renamed.Y + YYY - (VbScreen.ScreenHeight / 2)))
+        If (Player_Renamed.Y + CameraY > (VbScreen.ScreenHeight / 2)) And (Int(Player_Renamed.Y / 32) < E(1) - 9) Then CameraY = CInt(CameraY - (Player_Renamed.Y + CameraY - (VbScreen.ScreenHeight / 2)))
+        If (Player_Renamed.Y + CameraY < (VbScreen.ScreenHeight / 2)) And (Int(Player_Renamed.Y / 32) > 7) Then CameraY = CInt(CameraY - (Player_Renamed.Y + CameraY - (VbScreen.ScreenHeight / 2)))
 
         If Player_Renamed.Udødelig > 0 Then Player_Renamed.Udødelig = Player_Renamed.Udødelig - N
 
@@ -319,7 +319,7 @@ Bug:
         Dim A As Integer = 0
         Dim B As Short
         While A <= 999
-            If Objekter_Renamed(A).Enabled = True And (Objekter_Renamed(A).X + 636 > 0 - XXX) And (Objekter_Renamed(A).X - 36 < 0 - XXX + 1280) Then
+            If Objekter_Renamed(A).Enabled = True And (Objekter_Renamed(A).X + 636 > 0 - CameraX) And (Objekter_Renamed(A).X - 36 < 0 - CameraX + 1280) Then
                 B = DoObjekts(buffer, A, N)
                 If B = 2 Then Return NextGameState.Running
             End If
@@ -333,7 +333,7 @@ Bug:
     ''' The player structure is copied, but the object array is the live one, not a clone.
     ''' </summary>
     Public Function GetGameState()
-        Return New GameState(Objekter_Renamed, Player_Renamed, XXX, YYY)
+        Return New GameState(Objekter_Renamed, Player_Renamed, CameraX, CameraY)
     End Function
 
     ''' <summary>
@@ -612,7 +612,7 @@ L1:
         Dim Lengde As Short
         Debug.Print("Open level " & Level)
 
-        XXX = 0 : YYY = 0
+        CameraX = 0 : CameraY = 0
         Player_Renamed.Ok = True : DeleteAllObjekts()
 
         FileOpen(B, VbScreen.GetLevelPath("Level" & Level & ".dat"), OpenMode.Input)
@@ -809,61 +809,59 @@ L1:
         g.DrawString(H, VbScreen.GameFont, Brushes.Black, 0, Compatibility.TextHeight(g, VbScreen.GameFont, "A"))
     End Sub
 
-    Public Sub DrawBoks(G As Graphics, X As Short, Y As Short, XXX As Integer, YYY As Integer)
-        Dim IIIIII As Integer = XXX
-        Dim YYYYYY As Integer = YYY
+    Public Sub DrawBoks(G As Graphics, X As Short, Y As Short, offsetX As Integer, offsetY As Integer)
 
         If X < 0 Or Y < 0 Or X > E(0) Or Y > E(1) Then Exit Sub
 
-        If Bokser(X, Y) = "B" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 0, 0, vbSrcCopy)
-        If Bokser(X, Y) = "C" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW / 2, 0, vbSrcCopy)
-        If Bokser(X, Y) = "D" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW, 0, vbSrcCopy)
-        If Bokser(X, Y) = "E" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 1.5, 0, vbSrcCopy)
+        If Bokser(X, Y) = "B" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 0, 0, vbSrcCopy)
+        If Bokser(X, Y) = "C" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW / 2, 0, vbSrcCopy)
+        If Bokser(X, Y) = "D" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW, 0, vbSrcCopy)
+        If Bokser(X, Y) = "E" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 1.5, 0, vbSrcCopy)
 
-        If Bokser(X, Y) = "F" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW, BW * 0.5, vbSrcCopy)
-        If Bokser(X, Y) = "G" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 1.5, BW * 0.5, vbSrcCopy)
-        If Bokser(X, Y) = "H" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, 0, BW * 0.5, vbSrcCopy)
+        If Bokser(X, Y) = "F" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW, BW * 0.5, vbSrcCopy)
+        If Bokser(X, Y) = "G" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 1.5, BW * 0.5, vbSrcCopy)
+        If Bokser(X, Y) = "H" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, 0, BW * 0.5, vbSrcCopy)
 
         If Bokser(X, Y) = "I" Then 'Kullmynt
-            BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, CShort(CInt(State) * 16), 0, vbSrcAnd, 1)
+            BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, CShort(CInt(State) * 16), 0, vbSrcAnd, 1)
         End If
 
 
-        If Bokser(X, Y) = "J" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 0.5, BW * 0.5, vbSrcCopy)
-        If Bokser(X, Y) = "K" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 0.5, BW * 0.5, vbSrcCopy)
-        If Bokser(X, Y) = "L" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 0.5, BW * 0.5, vbSrcCopy)
-        If Bokser(X, Y) = "M" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 2, BW * 0.5, vbSrcCopy)
+        If Bokser(X, Y) = "J" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 0.5, BW * 0.5, vbSrcCopy)
+        If Bokser(X, Y) = "K" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 0.5, BW * 0.5, vbSrcCopy)
+        If Bokser(X, Y) = "L" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 0.5, BW * 0.5, vbSrcCopy)
+        If Bokser(X, Y) = "M" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 2, BW * 0.5, vbSrcCopy)
 
-        If Bokser(X, Y) = "Q" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, 0, BW * 2.5, vbSrcCopy)
-        If Bokser(X, Y) = "R" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, 0, BW * 2.5, vbSrcCopy)
-        If Bokser(X, Y) = "S" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, 0, BW * 2.5, vbSrcCopy)
-        If Bokser(X, Y) = "T" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW, BW * 3, vbSrcCopy)
+        If Bokser(X, Y) = "Q" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, 0, BW * 2.5, vbSrcCopy)
+        If Bokser(X, Y) = "R" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, 0, BW * 2.5, vbSrcCopy)
+        If Bokser(X, Y) = "S" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, 0, BW * 2.5, vbSrcCopy)
+        If Bokser(X, Y) = "T" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW, BW * 3, vbSrcCopy)
 
-        If Bokser(X, Y) = "U" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 1.5, BW * 3, vbSrcCopy)
-        If Bokser(X, Y) = "V" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 2, BW * 3, vbSrcCopy)
-        If Bokser(X, Y) = "W" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, 0, 3.5 * BH, vbSrcCopy)
-        If Bokser(X, Y) = "X" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 0.5, 3.5 * BH, vbSrcCopy)
+        If Bokser(X, Y) = "U" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 1.5, BW * 3, vbSrcCopy)
+        If Bokser(X, Y) = "V" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 2, BW * 3, vbSrcCopy)
+        If Bokser(X, Y) = "W" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, 0, 3.5 * BH, vbSrcCopy)
+        If Bokser(X, Y) = "X" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 0.5, 3.5 * BH, vbSrcCopy)
 
-        If Bokser(X, Y) = "0" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 2, 3.5 * BH, vbSrcCopy)
-        If Bokser(X, Y) = "1" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, 0, BW * 4, vbSrcCopy)
-        If Bokser(X, Y) = "2" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 0.5, BW * 4, vbSrcCopy)
-        If Bokser(X, Y) = "4" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 0.5, BW * 0.5, vbSrcCopy)
-        If Bokser(X, Y) = "5" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 0.5, BW * 0.5, vbSrcCopy)
-        If Bokser(X, Y) = "6" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 1.5, 3.5 * BH, vbSrcCopy)
-        If Bokser(X, Y) = "7" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 1.5, BW * 4, vbSrcCopy)
+        If Bokser(X, Y) = "0" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 2, 3.5 * BH, vbSrcCopy)
+        If Bokser(X, Y) = "1" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, 0, BW * 4, vbSrcCopy)
+        If Bokser(X, Y) = "2" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 0.5, BW * 4, vbSrcCopy)
+        If Bokser(X, Y) = "4" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 0.5, BW * 0.5, vbSrcCopy)
+        If Bokser(X, Y) = "5" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 0.5, BW * 0.5, vbSrcCopy)
+        If Bokser(X, Y) = "6" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 1.5, 3.5 * BH, vbSrcCopy)
+        If Bokser(X, Y) = "7" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 1.5, BW * 4, vbSrcCopy)
 
-        If Bokser(X, Y) = "Z" Then BitmapBlt(G, CShort(IIIIII + CShort((X * BW))), CShort(YYYYYY + CShort((Y * BH))), BW, BH, 0, BW * 2, BW * 2, vbSrcAnd)
+        If Bokser(X, Y) = "Z" Then BitmapBlt(G, CShort(offsetX + X * BW), CShort(offsetY + Y * BH), BW, BH, 0, BW * 2, BW * 2, vbSrcAnd)
     End Sub
 
     ''' <summary>
     ''' Returns 1 when the first point lies between 28 px left and 16 px right of the second, and
-    ''' between BOXSIZE above and ABFG below it (both exclusive); otherwise 0. For tile "1" the
+    ''' between BOXSIZE above and LowerReach below it (both exclusive); otherwise 0. For tile "1" the
     ''' lower reach is 8 px instead of BOXSIZE.
     ''' </summary>
     Public Function COLLIDE(XPOSITION1 As Short, YPOSITION1 As Short, XPOSITION2 As Short, YPOSITION2 As Short, BOXSIZE As Short, Ting As String) As Short
-        ABFG = BOXSIZE
-        If Ting = "1" Then ABFG = 8
-        If XPOSITION1 > (XPOSITION2 - 28) And XPOSITION1 < XPOSITION2 + (2 * 8) And YPOSITION1 > YPOSITION2 - BOXSIZE And YPOSITION1 < YPOSITION2 + ABFG Then COLLIDE = 1
+        LowerReach = BOXSIZE
+        If Ting = "1" Then LowerReach = 8
+        If XPOSITION1 > (XPOSITION2 - 28) And XPOSITION1 < XPOSITION2 + (2 * 8) And YPOSITION1 > YPOSITION2 - BOXSIZE And YPOSITION1 < YPOSITION2 + LowerReach Then COLLIDE = 1
     End Function
 
     Public Function CCOLLIDE(XPOSITION1 As Short, YPOSITION1 As Short, XPOSITION2 As Short, YPOSITION2 As Short, BOXSIZE As Short) As Short
@@ -1133,26 +1131,26 @@ L1:
 
         If X < 0 Then
             If X < -nWidth Then Exit Sub
-            XXXX = -X
+            ClipLeft = -X
         Else
-            XXXX = 0
+            ClipLeft = 0
         End If
 
         If Y < 0 Then
             If Y < -nHeight Then Exit Sub
-            YYYY = -Y
+            ClipTop = -Y
         Else
-            YYYY = 0
+            ClipTop = 0
         End If
 
         If X + nWidth > VbScreen.ScreenRect.Right Then
-            XY = CShort(VbScreen.ScreenRect.Right - (X + nWidth))
+            ClipRight = CShort(VbScreen.ScreenRect.Right - (X + nWidth))
         Else
-            XY = 0
+            ClipRight = 0
         End If
 
-        Dim Render As Rectangle = Rectangle.FromLTRB(XSrc * 2 + XXXX, YSrc * 2 + YYYY, XSrc * 2 + nWidth + XY, YSrc * 2 + nHeight)
-        Dim out As New Rectangle(X + XXXX, Y + YYYY, Render.Width, Render.Height)
+        Dim Render As Rectangle = Rectangle.FromLTRB(XSrc * 2 + ClipLeft, YSrc * 2 + ClipTop, XSrc * 2 + nWidth + ClipRight, YSrc * 2 + nHeight)
+        Dim out As New Rectangle(X + ClipLeft, Y + ClipTop, Render.Width, Render.Height)
 
         g.DrawImage(VbScreen.Pic(picIndex), out, Render.X, Render.Y, Render.Width, Render.Height, GraphicsUnit.Pixel)
     End Sub

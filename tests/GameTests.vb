@@ -39,7 +39,7 @@ Public Class GameTests
         Hold("Right", Sub() Ticks(g, 50))
         Ticks(g, 1)
         Assert.Equal(432.0, Pl.X)
-        Assert.Equal(320, Pl.X + CInt(GetF("XXX")))   ' the camera keeps the player in the middle
+        Assert.Equal(320, Pl.X + CInt(GetF("CameraX")))   ' the camera keeps the player in the middle
         Dim top = 320.0
         Hold("Up", Sub()
                        For i As Integer = 1 To 14
