@@ -219,11 +219,11 @@ Bug:
         ' Centres the camera on the player. The new offset works out to ScreenWidth/2 - X, so with
         ' a 640 px screen and X = 1000 it becomes -680 and the player is drawn at 320. Scrolling
         ' stops within 9 columns of either level end; vertically the top margin is 7 rows.
-        If (Player_Renamed.X + CameraX > (VbScreen.ScreenWidth / 2)) And (Int(Player_Renamed.X / 32) < E(0) - 9) Then CameraX = CInt(CameraX - (Player_Renamed.X + CameraX - (VbScreen.ScreenWidth / 2)))
-        If (Player_Renamed.X + CameraX < (VbScreen.ScreenWidth / 2)) And (Int(Player_Renamed.X / 32) > 9) Then CameraX = CInt(CameraX - (Player_Renamed.X + CameraX - (VbScreen.ScreenWidth / 2)))
+        If (Player_Renamed.X + CameraX > (VbScreen.ScreenWidth / 2)) And (Int(Player_Renamed.X / BW) < E(0) - 9) Then CameraX = CInt(CameraX - (Player_Renamed.X + CameraX - (VbScreen.ScreenWidth / 2)))
+        If (Player_Renamed.X + CameraX < (VbScreen.ScreenWidth / 2)) And (Int(Player_Renamed.X / BW) > 9) Then CameraX = CInt(CameraX - (Player_Renamed.X + CameraX - (VbScreen.ScreenWidth / 2)))
 
-        If (Player_Renamed.Y + CameraY > (VbScreen.ScreenHeight / 2)) And (Int(Player_Renamed.Y / 32) < E(1) - 9) Then CameraY = CInt(CameraY - (Player_Renamed.Y + CameraY - (VbScreen.ScreenHeight / 2)))
-        If (Player_Renamed.Y + CameraY < (VbScreen.ScreenHeight / 2)) And (Int(Player_Renamed.Y / 32) > 7) Then CameraY = CInt(CameraY - (Player_Renamed.Y + CameraY - (VbScreen.ScreenHeight / 2)))
+        If (Player_Renamed.Y + CameraY > (VbScreen.ScreenHeight / 2)) And (Int(Player_Renamed.Y / BH) < E(1) - 9) Then CameraY = CInt(CameraY - (Player_Renamed.Y + CameraY - (VbScreen.ScreenHeight / 2)))
+        If (Player_Renamed.Y + CameraY < (VbScreen.ScreenHeight / 2)) And (Int(Player_Renamed.Y / BH) > 7) Then CameraY = CInt(CameraY - (Player_Renamed.Y + CameraY - (VbScreen.ScreenHeight / 2)))
 
         If Player_Renamed.Udødelig > 0 Then Player_Renamed.Udødelig = Player_Renamed.Udødelig - N
 
@@ -239,15 +239,14 @@ Bug:
             Return NextGameState.Restart
         End If
 
-        ' 37, 39 and 38 are the virtual-key codes for left, right and up. The target position is
-        ' tested before moving. Only the left move is bounded by X > 0.
-        If GetKeyState(37) < 0 And Player_Renamed.X > 0 And Colisjon(buffer, CShort(Player_Renamed.X - PixelGo * N), CShort(Player_Renamed.Y), True, "Left") = 0 Then
+        ' The target position is tested before moving. Only the left move is bounded by X > 0.
+        If GetKeyState(VK_LEFT) < 0 And Player_Renamed.X > 0 And Colisjon(buffer, CShort(Player_Renamed.X - PixelGo * N), CShort(Player_Renamed.Y), True, "Left") = 0 Then
             Player_Renamed.X = Player_Renamed.X - PixelGo * N
             Player_Renamed.Vei = True
             Debug.Print("New X: " & Player_Renamed.X)
         End If
 
-        If GetKeyState(39) < 0 And Colisjon(buffer, CShort(Player_Renamed.X + PixelGo * N), CShort(Player_Renamed.Y), True, "Right") = 0 Then
+        If GetKeyState(VK_RIGHT) < 0 And Colisjon(buffer, CShort(Player_Renamed.X + PixelGo * N), CShort(Player_Renamed.Y), True, "Right") = 0 Then
             Player_Renamed.X = Player_Renamed.X + PixelGo * N
             Player_Renamed.Vei = False
             Debug.Print("New X: " & Player_Renamed.X)
@@ -255,13 +254,13 @@ Bug:
 
         ' A jump starts only while Ok is set, giving 10 ticks of rising at 8 px each, 80 px at
         ' most.
-        If GetKeyState(38) < 0 And Player_Renamed.Ok = True Then
+        If GetKeyState(VK_UP) < 0 And Player_Renamed.Ok = True Then
             Player_Renamed.Hopp = 5 * 2
             Player_Renamed.Ok = False
         End If
 
         ' Releasing up ends the rise at once, so a short press gives a lower jump.
-        If GetKeyState(38) >= 0 Then
+        If GetKeyState(VK_UP) >= 0 Then
             If Player_Renamed.Hopp <> 0 Then Player_Renamed.Hopp = 0
         End If
 
@@ -287,7 +286,7 @@ Bug:
             End If
 
             ' On landing, Y is rounded to the nearest row: Y = 70 gives Round(2.19) * 32 = 64.
-            If X = 1 Then Player_Renamed.Y = (System.Math.Round(Player_Renamed.Y / 32)) * 32
+            If X = 1 Then Player_Renamed.Y = (System.Math.Round(Player_Renamed.Y / BH)) * BH
             ' 2 means a tile handler reloaded the level, so the rest of this tick is skipped.
             If X = 2 Then Return NextGameState.Running
         End If
@@ -758,9 +757,9 @@ L1:
 
         For A = 1 To 6
             If (currState.player.Hjerter >= A) Then
-                If (currState.player.MaxH >= A) Then BitmapBlt(g, CShort(100 + ((40) + ((A - 1) * 32))), 2, BW, BH, 0, BW * 2, BW * 2.5, vbSrcAnd)
+                If (currState.player.MaxH >= A) Then BitmapBlt(g, CShort(100 + ((40) + ((A - 1) * BW))), 2, BW, BH, 0, BW * 2, BW * 2.5, vbSrcAnd)
             Else
-                If (currState.player.MaxH >= A) Then BitmapBlt(g, CShort(100 + ((40) + ((A - 1) * 32))), 2, BW, BH, 0, BW * 1.5, BW * 2.5, vbSrcAnd)
+                If (currState.player.MaxH >= A) Then BitmapBlt(g, CShort(100 + ((40) + ((A - 1) * BW))), 2, BW, BH, 0, BW * 1.5, BW * 2.5, vbSrcAnd)
             End If
         Next
 
@@ -776,7 +775,7 @@ L1:
             objOffsetX = LinearInterpolation(prevObjState, currState, deltaTicks, Function(c) c.objects(A).X)
             objOffsetY = LinearInterpolation(prevObjState, currState, deltaTicks, Function(c) c.objects(A).Y)
 
-            If (objOffsetX + (BW + (BW / 8)) > (0 - offsetX)) And (objOffsetX - (BW + (BW / 8)) < (0 - offsetX + 640)) Then
+            If (objOffsetX + (BW + (BW / 8)) > (0 - offsetX)) And (objOffsetX - (BW + (BW / 8)) < (0 - offsetX + VbScreen.ScreenWidth)) Then
                 Select Case s
                     Case Is = 0
                         If N = 1 Then BitmapBlt(g, CShort(offsetX + objOffsetX), CShort(offsetY + objOffsetY), BW, BH, 0, BW / 2, BW, vbSrcAnd)

@@ -186,8 +186,7 @@ Module VbScreen
                         down(3) = 0
                     End If
                 End If
-                ' 13 is the Windows virtual-key code for Enter.
-                If GetKeyState(13) < 0 Then
+                If GetKeyState(Keys.Return) < 0 Then
                     If down(4) = 0 Then
                         down(4) = 1
                         ' Without Resume, index 0 is New Game.
