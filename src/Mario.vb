@@ -7,13 +7,13 @@ Module Mario
     Private E(1) As Short
     Private State As Double
     Private Bokser(,) As String
-    Private H As Short
+    Private FramesPerSecond As Short
     Private LowerReach As Short
     Private LevelJustLoaded As Boolean
     Public Const SColor As Short = 24
     Public Pic1 As Image
     Public Igjen As Boolean
-    Public C As Integer
+    Public MusicSeconds As Integer
     Public Sound As Boolean
     Public ExitGame As Boolean
     Private Const BW As Short = 32
@@ -52,10 +52,10 @@ Module Mario
 
 
     Public Sub Game()
-        Dim BITvolIGJEN As BufferedGraphics
+        Dim BackBuffer As BufferedGraphics
         Dim BufferTarget As Graphics
-        Dim eX, eY As Integer
-        Dim A3, MIN As Short
+        Dim BufferWidth, BufferHeight As Integer
+        Dim FrameCount, LastSecond As Short
         ' Any run-time error here, or in a called routine without its own handler such as
         ' LoadLevel, lands at Bug. Bug shows the error and ends the process.
         On Error GoTo Bug
@@ -69,8 +69,8 @@ Module Mario
 
         Do
             VbScreen.Start()
-            If BITvolIGJEN IsNot Nothing Then BITvolIGJEN.Dispose() : BufferTarget.Dispose()
-            eX = 0 : eY = 0 : BITvolIGJEN = Nothing
+            If BackBuffer IsNot Nothing Then BackBuffer.Dispose() : BufferTarget.Dispose()
+            BufferWidth = 0 : BufferHeight = 0 : BackBuffer = Nothing
             Using G As Graphics = Form1.CreateGraphics
                 Dim gm As GameState = Nothing
                 Dim prevTickTime As Double = Double.NaN
@@ -101,12 +101,12 @@ Module Mario
                 While Not ExitGame
                     ' The back buffer matches the scaled window size, so it is recreated whenever
                     ' that size changes.
-                    If BITvolIGJEN Is Nothing OrElse eX <> CInt(VbScreen.ScaledWidth) OrElse eY <> CInt(VbScreen.ScaledHeight) Then
-                        If BITvolIGJEN IsNot Nothing Then BITvolIGJEN.Dispose() : BufferTarget.Dispose()
+                    If BackBuffer Is Nothing OrElse BufferWidth <> CInt(VbScreen.ScaledWidth) OrElse BufferHeight <> CInt(VbScreen.ScaledHeight) Then
+                        If BackBuffer IsNot Nothing Then BackBuffer.Dispose() : BufferTarget.Dispose()
                         BufferTarget = Form1.CreateGraphics
-                        BITvolIGJEN = VbScreen.context.Allocate(BufferTarget, New Rectangle(0, 0, VbScreen.ScaledWidth, VbScreen.ScaledHeight))
-                        eX = VbScreen.ScaledWidth
-                        eY = VbScreen.ScaledHeight
+                        BackBuffer = VbScreen.context.Allocate(BufferTarget, New Rectangle(0, 0, VbScreen.ScaledWidth, VbScreen.ScaledHeight))
+                        BufferWidth = VbScreen.ScaledWidth
+                        BufferHeight = VbScreen.ScaledHeight
                         Debug.Print("Reallocating buffer context")
                     End If
 
@@ -148,15 +148,15 @@ Module Mario
                     ' 16 as the coin frame column.
                     State += dt
                     If State >= 9 Then State = 0
-                    A3 = A3 + 1
-                    ' H becomes the number of frames drawn in the last wall-clock second. C counts
-                    ' seconds for the music restart.
-                    If DateAndTime.Second(TimeOfDay) <> MIN Then H = A3 : A3 = 0 : MIN = DateAndTime.Second(TimeOfDay) : C = C + 1
+                    FrameCount = FrameCount + 1
+                    ' Once a wall-clock second, FramesPerSecond takes the frames counted in it and
+                    ' MusicSeconds counts on toward the music restart.
+                    If DateAndTime.Second(TimeOfDay) <> LastSecond Then FramesPerSecond = FrameCount : FrameCount = 0 : LastSecond = DateAndTime.Second(TimeOfDay) : MusicSeconds = MusicSeconds + 1
 
                     ' After 36 second changes the MIDI is played again from the start, so the
                     ' music loops on a 36-second cycle.
-                    If C = 36 And Sound = True Then
-                        C = 0
+                    If MusicSeconds = 36 And Sound = True Then
+                        MusicSeconds = 0
 
                         If Sound = True Then MciSendString("play """ & VbScreen.GetResourcePath("bomber.mid") & """ from 0", 0, 0, 0)
                     End If
@@ -183,10 +183,10 @@ Module Mario
 
                         ' B is always screen-sized; the transform scales it to the window, and
                         ' nearest-neighbour sampling keeps the tiles sharp.
-                        BITvolIGJEN.Graphics.Transform = VbScreen.ScaledTransform
-                        BITvolIGJEN.Graphics.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
-                        BITvolIGJEN.Graphics.DrawImageUnscaled(B, 0, 0)
-                        BITvolIGJEN.Render()
+                        BackBuffer.Graphics.Transform = VbScreen.ScaledTransform
+                        BackBuffer.Graphics.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
+                        BackBuffer.Graphics.DrawImageUnscaled(B, 0, 0)
+                        BackBuffer.Render()
                     End Using
 
 
@@ -805,7 +805,7 @@ L1:
             End If
 
         Next A
-        g.DrawString(H, VbScreen.GameFont, Brushes.Black, 0, Compatibility.TextHeight(g, VbScreen.GameFont, "A"))
+        g.DrawString(FramesPerSecond, VbScreen.GameFont, Brushes.Black, 0, Compatibility.TextHeight(g, VbScreen.GameFont, "A"))
     End Sub
 
     Public Sub DrawBoks(G As Graphics, X As Short, Y As Short, offsetX As Integer, offsetY As Integer)

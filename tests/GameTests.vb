@@ -21,7 +21,7 @@ Public Class GameTests
     <Fact>
     Sub NewGameStartsLevelOneAndLoopsTheMusic()
         Dim p = Pl : p.Liv = 1 : p.Hjerter = 3 : p.XX = 40 : p.YY = 10 : p.Level = 2 : Pl = p
-        Mario.C = 34
+        Mario.MusicSeconds = 34
         Dim s = Sounds(Sub() RunGame("sleep 0.5; k Return", 4))
         p = Pl
         Assert.Equal({1, 5, 1, 3, 0, 0, 64, 320}, {p.Level, p.Liv, p.Hjerter, p.MaxH, p.XX, p.YY, p.X, p.Y})
