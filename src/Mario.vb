@@ -161,7 +161,7 @@ Module Mario
                         If Sound = True Then MciSendString("play """ & VbScreen.GetResourcePath("bomber.mid") & """ from 0", 0, 0, 0)
                     End If
 
-                    Using bg As Object = Graphics.FromImage(B)
+                    Using bg As Graphics = Graphics.FromImage(B)
                         bg.InterpolationMode = Drawing2D.InterpolationMode.NearestNeighbor
                         DrawAll(bg, gm, GetGameState(), curTickTime - prevTickTime)
 
@@ -654,13 +654,11 @@ L1:
                     Dim X2 As Short
                     Dim Y2 As Short
                     Dim T2 As Short
-                    ' The names are swapped here, but the first argument is still the column
-                    ' position in pixels.
-                    Y2 = (C - 1) * BW
-                    X2 = D * BH
+                    X2 = (C - 1) * BW
+                    Y2 = D * BH
                     T2 = 2
 
-                    CreateObjekt(Y2, X2, T2)
+                    CreateObjekt(X2, Y2, T2)
 
                     Bokser(C - 1, D) = "A"
                 End If
@@ -683,11 +681,11 @@ L1:
                     Dim X2 As Short
                     Dim Y2 As Short
                     Dim T2 As Short
-                    Y2 = (C - 1) * BW
-                    X2 = D * BH
+                    X2 = (C - 1) * BW
+                    Y2 = D * BH
                     T2 = 7
 
-                    CreateObjekt(Y2, X2, T2)
+                    CreateObjekt(X2, Y2, T2)
 
                     Bokser(C - 1, D) = "1"
                 End If
@@ -874,11 +872,11 @@ L1:
     ''' when nothing blocks, 1 for a solid tile, and 2 when a tile handler reloaded the level. "A",
     ''' "T", "U" and "W" never block.
     ''' </summary>
-    Public Function Colisjon(G As Graphics, XX As Short, YY As Short, Play As Boolean, Command_Renamed As String) As Short
+    Public Function Colisjon(G As Graphics, XX As Short, YY As Short, Play As Boolean, Direction As String) As Short
         Dim X, Y, Z, AA, A, B As Short
 
 
-        Select Case LCase(Command_Renamed)
+        Select Case LCase(Direction)
             Case Is = "left"
                 X = Int(XX / BW) - 1
                 B = Int(XX / BW)
@@ -1059,15 +1057,15 @@ L1:
     ''' Only Enabled is cleared; other fields stay until CreateObjekt reuses the slot.
     ''' </summary>
     Public Sub DeleteAllObjekts()
-        Dim A As Object
+        Dim A As Integer
         For A = 0 To 999
             Objekter_Renamed(A).Enabled = False
         Next A
     End Sub
 
     Public Sub CreateObjekt(ByRef X As Short, ByRef Y As Short, ByRef Tag As Short)
-        Dim A As Object
-        Dim B As Object
+        Dim A As Integer
+        Dim B As Integer
         For A = 0 To 999
             If Objekter_Renamed(A).Enabled = False Then
                 B = A
